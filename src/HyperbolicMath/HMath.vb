@@ -1,0 +1,132 @@
+Option Strict On
+Imports RMA
+
+Namespace HyperbolicMath
+
+    ''' <summary>
+    ''' Shared helpers for mapping plane points onto a Poincare disc and building segments on it.
+    ''' </summary>
+    Public NotInheritable Class HMath
+
+        ''' <summary>
+        ''' Threshold used by PoincareSegment to treat endpoints as coincident or as lying on the
+        ''' disc centre.
+        ''' </summary>
+        Public Const tolerance As Double = 0.0000000000000001
+
+        ' Mapping
+
+        ''' <summary>
+        ''' Projects a point from the plane onto the Poincare Disc (radius 1.0).
+        ''' </summary>
+        ''' <param name="x">X value of plane point.</param>
+        ''' <param name="y">Y value of plane point.</param>
+        ''' <param name="xm">Projected x value.</param>
+        ''' <param name="ym">Projected y value.</param>
+        ''' <returns>True if succesful.</returns>
+        Public Shared Function MapToPoincareDisc(ByVal x As Double, ByVal y As Double, _
+                                                 ByRef xm As Double, ByRef ym As Double) As Boolean
+
+            ' Without this branch the centre would not map to itself: Atan2(0, 0) gives 0 and s
+            ' gives 1, so the output would be (1, 0).
+            If Math.Abs(x) < 1.0E-32 AndAlso Math.Abs(y) < 1.0E-32 Then
+                xm = 0
+                ym = 0
+                Return True
+            End If
+
+            Dim teta As Double = Math.Atan2(y, x)
+            Dim r As Double = Math.Sqrt(x * x + y * y)
+
+            ' The output distance from the centre is s and does not depend on the input direction.
+            ' For example, r = 0.5 gives s = 1 / 0.75 = 1.333.
+            Dim s As Double = 1.0 / (1.0 - r * r)
+            xm = s * Math.Cos(teta)
+            ym = s * Math.Sin(teta)
+
+            Return True
+        End Function
+
+        ''' <summary>
+        ''' Projects a point from the plane onto the Poincare Disc (general radius).
+        ''' </summary>
+        ''' <param name="x">X-value of plane point.</param>
+        ''' <param name="y">Y.value of plane point.</param>
+        ''' <param name="xm">Projected X-value.</param>
+        ''' <param name="ym">Projected Y-value.</param>
+        ''' <param name="disc">Poincare Disc to project on.</param>
+        ''' <returns>True if successful.</returns>
+        Public Shared Function MapToPoincareDisc(ByVal x As Double, ByVal y As Double, _
+                                                 ByRef xm As Double, ByRef ym As Double, _
+                                                 ByVal disc As OpenNURBS.IOnCircle) As Boolean
+            ' error condition
+            If disc.radius <= 1.0E-32 Then Return False
+
+            ' scaling
+            x -= disc.plane.origin.x
+            ' Only the world X and Y of the plane origin are subtracted, which moves the point
+            ' into unit-disc coordinates before the radius scaling.
+            y -= disc.plane.origin.y
+            Dim z As Double = 1.0 / disc.radius
+            x *= z
+            y *= z
+
+            ' The result is in unit-disc units, so the scaling and translation below undo the
+            ' steps above in reverse order.
+            If MapToPoincareDisc(x, y, xm, ym) = False Then Return False
+
+            ' dilate
+            xm *= disc.radius
+            ym *= disc.radius
+
+            xm += disc.plane.origin.x
+            ym += disc.plane.origin.y
+
+            Return True
+        End Function
+
+        ' Hyperbolic segments on the Poincare Disc
+
+        Public Enum HyperbolicSegment
+            ''' <summary>
+            ''' Returned when the two endpoints coincide within tolerance or a length check fails.
+            ''' </summary>
+            Invalid
+            Line
+            Arc
+        End Enum
+
+        Public Shared Function PoincareSegment(ByVal x0 As Double, ByVal y0 As Double, _
+                                               ByVal x1 As Double, ByVal y1 As Double, _
+                                               ByRef arc As OpenNURBS.OnArc, ByRef line As OpenNURBS.OnLine) As HyperbolicSegment
+
+            ' paramterer
+            If Math.Abs(x1 - x0) < tolerance AndAlso Math.Abs(y1 - y0) < tolerance Then Return HyperbolicSegment.Invalid
+
+            ' points on origin
+            If Math.Abs(x0) < tolerance AndAlso Math.Abs(y0) < tolerance Then
+                ' A segment with one end on the disc centre is returned as a straight line.
+                ' Hyperbolic geodesics through the centre are diameters.
+                line = New OpenNURBS.OnLine(New OpenNURBS.On3dPoint(x0, y0, 0.0), New OpenNURBS.On3dPoint(x1, y1, 0.0))
+                Return HyperbolicSegment.Line
+            End If
+            If Math.Abs(x1) < tolerance AndAlso Math.Abs(y1) < tolerance Then
+                line = New OpenNURBS.OnLine(New OpenNURBS.On3dPoint(x0, y0, 0.0), New OpenNURBS.On3dPoint(x1, y1, 0.0))
+                Return HyperbolicSegment.Line
+            End If
+
+            ' error condition
+            Dim d0 As Double = Math.Sqrt(x0 * x0 + y0 * y0)
+            If d0 < tolerance Then Return HyperbolicSegment.Invalid
+            Dim d1 As Double = 1.0 / d0
+
+            Dim unit As New OpenNURBS.On3dVector(x0, y0, 0.0)
+            unit.Unitize()
+            unit *= d1
+
+            Return Nothing
+        End Function
+
+    End Class
+
+End Namespace
