@@ -322,6 +322,19 @@ Namespace GridComponents
         End Function
 
         ''' <summary>
+        ''' Returns each point's move from A to B times the factor, the velocity for the next
+        ''' iteration. For example, a move of (0.2, 0, 0) with factor 0.5 gives (0.1, 0, 0).
+        ''' </summary>
+        Private Function Motion(ByVal A As P(), ByVal B As P(), ByVal factor As Double) As P()
+            Dim velocity As P() = New P(A.Length - 1) {}
+            For i As Integer = 0 To A.Length - 1
+                velocity(i) = New P(A(i), B(i))
+                velocity(i).Mul(factor)
+            Next
+            Return velocity
+        End Function
+
+        ''' <summary>
         ''' Returns the largest per-point sum of absolute coordinate changes. For example, a move of
         ''' (0.003, 0.002, 0) gives 0.005.
         ''' </summary>

@@ -124,7 +124,21 @@ Namespace HyperbolicMath
             unit.Unitize()
             unit *= d1
 
-            Return Nothing
+            ' The segment lies on the circle through both points and the first point's inverse; it
+            ' is straight when both points lie on one diameter.
+            If Math.Abs(x0 * y1 - y0 * x1) < tolerance Then
+                line = New OpenNURBS.OnLine(New OpenNURBS.On3dPoint(x0, y0, 0.0), New OpenNURBS.On3dPoint(x1, y1, 0.0))
+                Return HyperbolicSegment.Line
+            End If
+            Dim p0 As New OpenNURBS.On3dPoint(x0, y0, 0.0)
+            Dim p1 As New OpenNURBS.On3dPoint(x1, y1, 0.0)
+            Dim circle As New OpenNURBS.OnArc(p0, p1, New OpenNURBS.On3dPoint(unit.x, unit.y, 0.0))
+            ' The arc inside the disc lies on the far side of the chord from the inverse point.
+            Dim n As New OpenNURBS.On3dVector(y0 - y1, x1 - x0, 0.0)
+            n.Unitize()
+            If (unit.x - x0) * n.x + (unit.y - y0) * n.y > 0 Then n = -n
+            arc = New OpenNURBS.OnArc(p0, circle.plane.origin + n * circle.radius, p1)
+            Return HyperbolicSegment.Arc
         End Function
 
     End Class
