@@ -17,7 +17,6 @@ Namespace Grasshopper.Kernel
     End Enum
 
     Public Enum GH_RuntimeMessageLevel
-        Remark
         Warning
         [Error]
     End Enum
