@@ -8,12 +8,8 @@ Namespace RMA.OpenNURBS
     ''' <summary>Holds the continuity kinds used when searching for curve discontinuities.</summary>
     Public NotInheritable Class IOn
         Public Enum continuity
-            unknown_continuity = 0
             C0_continuous = 1
             C1_continuous = 2
-            C2_continuous = 3
-            G1_continuous = 4
-            G2_continuous = 5
         End Enum
     End Class
 
@@ -207,8 +203,8 @@ Namespace RMA.OpenNURBS
             Return True
         End Function
 
-        ''' <summary>The first parameter in (t0, t1) where position (C0) or tangent direction (C1, G1)
-        ''' or also curvature (C2, G2) jumps; False when there is none.</summary>
+        ''' <summary>The first parameter in (t0, t1) where position (C0) or also tangent direction (C1)
+        ''' jumps; False when there is none.</summary>
         Public Function GetNextDiscontinuity(ByVal c As IOn.continuity, ByVal t0 As Double, ByVal t1 As Double, ByRef t As Double) As Boolean
             Dim dom As OnInterval = Domain()
             For Each b As Double In Breaks()
@@ -219,15 +215,10 @@ Namespace RMA.OpenNURBS
         End Function
 
         Private Function IsBreak(ByVal c As IOn.continuity, ByVal b As Double) As Boolean
-            Dim l1 As On3dVector = Nothing, l2 As On3dVector = Nothing, r1 As On3dVector = Nothing, r2 As On3dVector = Nothing
-            Dim pl As On3dPoint = Evaluate(b, True, l1, l2), pr As On3dPoint = Evaluate(b, False, r1, r2)
-            If pl.DistanceTo(pr) > 0.00000001 Then Return True
+            Dim d1 As On3dVector = Nothing, d2 As On3dVector = Nothing
+            If Evaluate(b, True, d1, d2).DistanceTo(Evaluate(b, False, d1, d2)) > 0.00000001 Then Return True
             If c = IOn.continuity.C0_continuous Then Return False
-            If (Tangent(b, True) - Tangent(b, False)).Length() > 0.00000001 Then Return True
-            If c <> IOn.continuity.C2_continuous AndAlso c <> IOn.continuity.G2_continuous Then Return False
-            Dim kl As On3dVector = (l2 - l1 * ((l1 * l2) / (l1 * l1))) * (1.0 / (l1 * l1))
-            Dim kr As On3dVector = (r2 - r1 * ((r1 * r2) / (r1 * r1))) * (1.0 / (r1 * r1))
-            Return (kl - kr).Length() > 0.00000001 * (1.0 + kl.Length())
+            Return (Tangent(b, True) - Tangent(b, False)).Length() > 0.00000001
         End Function
     End Class
 
@@ -274,10 +265,6 @@ Namespace RMA.OpenNURBS
     ''' <summary>A polyline with parameters 0, 1, 2, ... at its vertices.</summary>
     Public Class OnPolylineCurve : Inherits OnCurve
         Public m_pline As OnPolyline
-
-        Public Sub New()
-            m_pline = New OnPolyline()
-        End Sub
 
         Public Sub New(ByVal pline As OnPolyline)
             m_pline = New OnPolyline()
@@ -502,13 +489,8 @@ Namespace RMA.OpenNURBS
                 If Not Double.IsNaN(last) AndAlso t - last <= 0.000000001 * (1.0 + Math.Abs(b - a)) Then Continue For
                 last = t
                 Dim x As New OnX_EVENT()
-                x.m_type = 1
                 x.m_a(0) = t : x.m_a(1) = t
                 x.m_pointA(0) = PointAt(t) : x.m_pointA(1) = x.m_pointA(0)
-                Dim u As Double, v As Double
-                proj.Find(x.m_pointA(0), u, v)
-                x.m_b(0) = u : x.m_b(1) = v : x.m_b(2) = u : x.m_b(3) = v
-                x.m_pointB(0) = srf.PointAt(u, v) : x.m_pointB(1) = x.m_pointB(0)
                 events.Add(x)
                 added += 1
             Next
@@ -553,16 +535,11 @@ Namespace RMA.OpenNURBS
         End Function
     End Class
 
-    ''' <summary>One curve/surface intersection: curve parameter(s) in m_a, surface (u, v) in m_b.</summary>
+    ''' <summary>One curve/surface intersection: the curve parameter(s) in m_a.</summary>
     Public Class OnX_EVENT
-        ''' <summary>1 for a point event.</summary>
-        Public m_type As Integer
         Public m_a(1) As Double
-        Public m_b(3) As Double
         ''' <summary>The point on the curve.</summary>
         Public m_pointA(1) As On3dPoint
-        ''' <summary>The point on the surface.</summary>
-        Public m_pointB(1) As On3dPoint
     End Class
 
     Public Class ArrayOnX_EVENT : Inherits List(Of OnX_EVENT)
