@@ -105,10 +105,20 @@ Public Class CurveTests
             Near(0, 0, 1, f.zaxis)
             Near(straight(0).xaxis.x, straight(0).xaxis.y, straight(0).xaxis.z, f.xaxis)
         Next
-        Dim loop3d As OnPolylineCurve = Polyline(P(0, 0, 0), P(10, 0, 0), P(10, 10, 5), P(0, 10, 0), P(0, 0, 0))
+        Dim loop3d As OnPolylineCurve = Polyline(P(0, 0, 0), P(10, 0, 0), P(10, 10, 0), P(0, 10, 10), P(0, 0, 0))
         Dim closed As GH_Component = Solve("PFrames", loop3d, 8, True)
-        Assert.Equal(8, Out(closed, 0).Count)
         Assert.Equal(8, Out(closed, 1).Count)
+        ' frame i turns by i/8 of the twist between the last untwisted frame and the first
+        Dim raw() As OnPlane = Nothing
+        Dim ts() As Double = Out(closed, 1).ConvertAll(Function(t) CDbl(t)).ToArray()
+        RMA.Rhino.RhUtil.RhinoGet1RailFrames(loop3d, ts, V(0, 1, 0), raw)
+        Dim lastX As On3dVector = raw(0).ClosestPointTo(raw(0).origin + raw(7).xaxis) - raw(0).origin
+        lastX.Unitize()
+        Dim twist As Double = Math.Acos(raw(0).xaxis * lastX)
+        Assert.True(twist > 0.1)
+        For i As Integer = 0 To 7
+            Assert.Equal(i / 8.0 * twist, Math.Acos(Math.Min(1.0, raw(i).xaxis * Out(closed, 0)(i).xaxis)), 6)
+        Next
         Dim unaligned As List(Of Object) = Out(Solve("PFrames", loop3d, 8, False), 0)
         Near(1, 0, 0, unaligned(0).zaxis)
     End Sub
