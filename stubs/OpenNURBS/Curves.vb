@@ -343,11 +343,6 @@ Namespace RMA.OpenNURBS
             Create(degree, points, Nothing, Nothing)
         End Sub
 
-        ''' <summary>General form; weights Nothing means all 1, knots Nothing means clamped uniform.</summary>
-        Public Sub New(ByVal degree As Integer, ByVal points As IEnumerable(Of IOn3dPoint), ByVal weights As IEnumerable(Of Double), ByVal knots As IEnumerable(Of Double))
-            Create(degree, points, weights, knots)
-        End Sub
-
         ''' <summary>Replaces the curve; False (and unchanged) when counts or knots do not fit.</summary>
         Public Function Create(ByVal degree As Integer, ByVal points As IEnumerable(Of IOn3dPoint), ByVal weights As IEnumerable(Of Double), ByVal knots As IEnumerable(Of Double)) As Boolean
             If points Is Nothing Then Return False

@@ -320,10 +320,6 @@ Namespace RMA.OpenNURBS
             If t < 0.0 Then t += 2.0 * Math.PI
             Return True
         End Function
-
-        Public Function IsValid() As Boolean
-            Return radius > 0.0 AndAlso plane.IsValid()
-        End Function
     End Class
 
     Public Class OnCircle : Inherits IOnCircle
