@@ -119,6 +119,13 @@ Public Class CurveTests
         For i As Integer = 0 To 7
             Assert.Equal(i / 8.0 * twist, Math.Acos(Math.Min(1.0, raw(i).xaxis * Out(closed, 0)(i).xaxis)), 6)
         Next
+        ' on a smooth loop the correction closes the twist instead of doubling it
+        Dim twisted As New OnNurbsCurve(3, New List(Of On3dPoint) From {P(0, 0, 0), P(4, 0, 0), P(10, 0, 3), P(10, 10, 0), P(0, 10, 6), P(-4, 0, 0), P(0, 0, 0)})
+        Dim fs As List(Of Object) = Out(Solve("PFrames", twisted, 32, True), 0)
+        Dim first As OnPlane = fs(0)
+        Dim closing As On3dVector = first.ClosestPointTo(first.origin + fs(31).xaxis) - first.origin
+        closing.Unitize()
+        Assert.True(first.xaxis * closing > 0.999)
         Dim unaligned As List(Of Object) = Out(Solve("PFrames", loop3d, 8, False), 0)
         Near(1, 0, 0, unaligned(0).zaxis)
     End Sub

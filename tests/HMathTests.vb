@@ -8,13 +8,15 @@ Public Class HMathTests
     Public Sub MapsOntoTheUnitDiscAndOntoAnyCircle()
         Dim xm, ym As Double
         Assert.True(HMath.MapToPoincareDisc(0.5, 0, xm, ym))
-        Assert.Equal(1 / 0.75, xm, 9)
+        Assert.Equal(Math.Sqrt(5) - 2, xm, 9)
+        Assert.True(HMath.MapToPoincareDisc(3, 4, xm, ym))
+        Assert.True(xm > 0 AndAlso xm * xm + ym * ym < 1)
         Assert.True(HMath.MapToPoincareDisc(0, 0, xm, ym))
         Assert.Equal(0.0, xm)
         Dim disc As New OnCircle(New OnPlane(P(10, 0, 0), V(1, 0, 0), V(0, 1, 0)), 2.0)
         Assert.True(HMath.MapToPoincareDisc(10, 1, xm, ym, disc))
         Assert.Equal(10.0, xm, 9)
-        Assert.Equal(2 / 0.75, ym, 9)
+        Assert.Equal(2 * (Math.Sqrt(5) - 2), ym, 9)
         Assert.False(HMath.MapToPoincareDisc(1, 1, xm, ym, New OnCircle(New OnPlane(), 0.0)))
     End Sub
 

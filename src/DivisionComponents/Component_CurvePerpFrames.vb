@@ -81,10 +81,11 @@ Public Class Component_CurvePerpFrames
 
                         ' m is the chord length between the unit vectors xaxis and vecB, and
                         ' 2*asin(m/2) is the angle between them. For example, m = √2 gives tt =
-                        ' π/2. The result is unsigned, from 0 to π.
+                        ' π/2. tt then takes the sign that turns the frames back against the twist.
                         Dim m As Double = (pln(0).xaxis.x - vecB.x) * (pln(0).xaxis.x - vecB.x) + (pln(0).xaxis.y - vecB.y) * (pln(0).xaxis.y - vecB.y) + (pln(0).xaxis.z - vecB.z) * (pln(0).xaxis.z - vecB.z)
                         m = Math.Sqrt(m)
                         Dim tt As Double = 2 * Math.Asin(0.5 * m)
+                        If OnUtil.ON_CrossProduct(pln(0).xaxis, vecB) * pln(0).zaxis > 0 Then tt = -tt
 
                         For i As Integer = 1 To pln.Length - 1
                             ' The rotation grows linearly with the frame index. With 10 frames,

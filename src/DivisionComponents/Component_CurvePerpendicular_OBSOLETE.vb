@@ -53,13 +53,15 @@ Public Class Component_CurvePerpendicular_OBSOLETE
         Dim crv_t As New Arraydouble
 
         If RhUtil.RhinoDivideCurve(on_crv, i_div, 0, False, True, crv_divpts, crv_t) Then
+            Dim plns As New Collections.Generic.List(Of OnPlane)
             For Each t As Double In crv_t
                 ' The tangent becomes the plane's z axis. The in-plane x and y directions come
                 ' from OnPlane alone, so nothing keeps them aligned from one frame to the next.
                 Dim pln As New OnPlane(on_crv.PointAt(t), on_crv.TangentAt(t))
-                iData.SetData(0, pln)
-                iData.SetData(1, t)
+                plns.Add(pln)
             Next
+            iData.SetDataList(0, plns)
+            iData.SetDataList(1, crv_t)
         End If
     End Sub
 

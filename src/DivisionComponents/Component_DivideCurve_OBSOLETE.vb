@@ -53,11 +53,14 @@ Public Class Component_DivideCurve_OBSOLETE
     If RhUtil.RhinoDivideCurve(crv, tValue, 0, False, True, points, params) Then
       ' Points and tangents are evaluated on the curve at each returned parameter; the points
       ' array is not read.
+      Dim pts As New Collections.Generic.List(Of On3dPoint), tangents As New Collections.Generic.List(Of On3dVector)
       For Each t As Double In params
-        iData.SetData(0, crv.PointAt(t))
-        iData.SetData(1, crv.TangentAt(t))
-        iData.SetData(2, t)
+        pts.Add(crv.PointAt(t))
+        tangents.Add(crv.TangentAt(t))
       Next
+      iData.SetDataList(0, pts)
+      iData.SetDataList(1, tangents)
+      iData.SetDataList(2, params)
     End If
   End Sub
 

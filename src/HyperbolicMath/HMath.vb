@@ -27,8 +27,7 @@ Namespace HyperbolicMath
         Public Shared Function MapToPoincareDisc(ByVal x As Double, ByVal y As Double, _
                                                  ByRef xm As Double, ByRef ym As Double) As Boolean
 
-            ' Without this branch the centre would not map to itself: Atan2(0, 0) gives 0 and s
-            ' gives 1, so the output would be (1, 0).
+            ' The centre maps to itself.
             If Math.Abs(x) < 1.0E-32 AndAlso Math.Abs(y) < 1.0E-32 Then
                 xm = 0
                 ym = 0
@@ -39,8 +38,8 @@ Namespace HyperbolicMath
             Dim r As Double = Math.Sqrt(x * x + y * y)
 
             ' The output distance from the centre is s and does not depend on the input direction.
-            ' For example, r = 0.5 gives s = 1 / 0.75 = 1.333.
-            Dim s As Double = 1.0 / (1.0 - r * r)
+            ' s stays below 1 for every r. For example, r = 0.5 gives s = 0.5 / (1 + √1.25) = 0.236.
+            Dim s As Double = r / (1.0 + Math.Sqrt(1.0 + r * r))
             xm = s * Math.Cos(teta)
             ym = s * Math.Sin(teta)
 

@@ -73,7 +73,7 @@ Namespace PointComponents
 
                 Dim l_test As Double = Double.MaxValue ' The distance to beat
                 ' If no member yields a point, the point output is Nothing and the distance output
-                ' stays at Double.MaxValue.
+                ' is left empty.
                 Dim p_closest As On3dPoint = Nothing ' The point to beat
 
                 Dim IGH_gMember As IGH_GeometricGoo
@@ -96,7 +96,7 @@ Namespace PointComponents
 
                 'Assign closest point and distance values to their respective parameters
                 DA.SetData(0, p_closest)
-                DA.SetData(1, l_test)
+                If p_closest IsNot Nothing Then DA.SetData(1, l_test)
             Else
                 ' Initially declare a list of GH_Point, and GH_Number 
                 ' ,wherein we will copy all the point coordinates
@@ -201,9 +201,10 @@ Namespace PointComponents
                     Dim geo_msh As GH_Mesh = geo
                     ' A unit-step segment from pt toward (pt.x+1, pt.y+1, pt.z+1) is pulled onto
                     ' the mesh with tolerance 0.0001. The first vertex of the pulled polyline is
-                    ' then returned.
+                    ' then returned, or Nothing when nothing is pulled.
                     Dim dir As OnLineCurve = New OnLineCurve(pt, New On3dPoint(pt.x + 1, pt.y + 1, pt.z + 1))
                     Dim pKrv As OnPolylineCurve = RhUtil.RhinoPullCurveToMesh(dir, geo_msh.Mesh, 0.0001)
+                    If pKrv Is Nothing Then Return Nothing
                     Return pKrv.m_pline(0)
                 End If
             End If

@@ -303,6 +303,7 @@ Namespace Grasshopper.Kernel
         Private ReadOnly m_item As Integer
         Private ReadOnly m_iteration As Integer
         Private ReadOnly m_outPath As GH_Path
+        Private ReadOnly m_setAt As New Dictionary(Of Integer, Integer)
 
         Public Sub New(ByVal owner As GH_Component, ByVal branches As IList(), ByVal paths As GH_Path(), ByVal item As Integer, ByVal iteration As Integer, ByVal outPath As GH_Path)
             m_owner = owner : m_branches = branches : m_paths = paths
@@ -341,8 +342,13 @@ Namespace Grasshopper.Kernel
             Return True
         End Function
 
+        ''' <summary>Sets this call's one item of output index: a later call replaces it.</summary>
         Public Function SetData(ByVal index As Integer, ByVal data As Object) As Boolean Implements IGH_DataAccess.SetData
-            Return SetDataList(index, New Object() {data})
+            Dim output As GH_Param = m_owner.Params.Output(index)
+            Dim branch As List(Of IGH_Goo) = output.VolatileData.EnsurePath(m_outPath)
+            If Not m_setAt.ContainsKey(index) Then m_setAt(index) = branch.Count : branch.Add(Nothing)
+            branch(m_setAt(index)) = GH_Convert.ToGoo(output.Kind, data)
+            Return True
         End Function
 
         Public Function SetDataList(ByVal index As Integer, ByVal data As IEnumerable) As Boolean Implements IGH_DataAccess.SetDataList
