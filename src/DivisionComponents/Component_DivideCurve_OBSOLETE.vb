@@ -51,14 +51,12 @@ Public Class Component_DivideCurve_OBSOLETE
 
     ' A length of 0 makes this divide by the segment count tValue.
     If RhUtil.RhinoDivideCurve(crv, tValue, 0, False, True, points, params) Then
-      ' Points and tangents are evaluated on the curve at each returned parameter; the points
-      ' array is not read.
-      Dim pts As New Collections.Generic.List(Of On3dPoint), tangents As New Collections.Generic.List(Of On3dVector)
+      ' Tangents are evaluated on the curve at each returned parameter.
+      Dim tangents As New Collections.Generic.List(Of On3dVector)
       For Each t As Double In params
-        pts.Add(crv.PointAt(t))
         tangents.Add(crv.TangentAt(t))
       Next
-      iData.SetDataList(0, pts)
+      iData.SetDataList(0, points)
       iData.SetDataList(1, tangents)
       iData.SetDataList(2, params)
     End If
