@@ -1,4 +1,4 @@
-' Stand-in for the CAD SDK's curve classes, part 2: the curve base, line, polyline
+' Stand-in for the CAD SDK's curve classes: the curve base, line, polyline
 ' and NURBS curves, continuity kinds and curve/surface intersection events. Written from what the
 ' plug-in calls and from textbook NURBS math; the SDK itself is not available here.
 Imports System.Collections.Generic

@@ -1,4 +1,4 @@
-' Stand-in for the CAD SDK's geometry kernel (RMA.OpenNURBS), part 1: vectors, points, planes,
+' Stand-in for the CAD SDK's geometry kernel (RMA.OpenNURBS): vectors, points, planes,
 ' intervals, lines, circles, arcs, polylines, colours, boxes and arrays. Written from what the
 ' plug-in calls; the SDK itself is not available here.
 Imports System.Collections.Generic

@@ -1,4 +1,4 @@
-' Stand-in for the CAD SDK's surface classes, part 3: the surface base, NURBS
+' Stand-in for the CAD SDK's surface classes: the surface base, NURBS
 ' surfaces, spheres, boundary representations and meshes, plus the host editor's goo that wraps
 ' them. Written from what the plug-in calls and from textbook NURBS
 ' math; the SDK itself is not available here.
