@@ -119,7 +119,7 @@ Public Class Component_VectorDisplay : Inherits GH_Component
 
     Public Overrides ReadOnly Property Exposure() As Grasshopper.Kernel.GH_Exposure
         Get
-            Return CType(3, GH_Exposure)
+            Return GH_Exposure.tertiary
         End Get
     End Property
 
@@ -226,8 +226,8 @@ Public Class Component_VectorDisplay : Inherits GH_Component
 
             'Default draw
             If m_col Is Nothing Then
-                ' Vectors are drawn on channel 0 only, so other channels draw nothing.
-                If Channel = CType(0, GH_ConduitChannel) Then
+                ' Vectors are drawn on the wires channel only, so other channels draw nothing.
+                If Channel = GH_ConduitChannel.Wires Then
                     Draw_SetupDefaultWireColour(Conduit)
 
                     For i = 0 To (m_Data.Count - 1)
@@ -235,7 +235,7 @@ Public Class Component_VectorDisplay : Inherits GH_Component
                     Next i
                 End If
             Else
-                If Channel = CType(0, GH_ConduitChannel) Then
+                If Channel = GH_ConduitChannel.Wires Then
                     For i = 0 To (m_Data.Count - 1)
                         Conduit.SetupAttributes(m_col(i))
                         Conduit.DrawVector(m_Data(i))
