@@ -66,17 +66,17 @@ Public Class Component_VectorDisplay : Inherits GH_Component
         End If
 
         'Get input data
-        Dim m_anchor As GH_Point = Nothing
+        Dim anchor As GH_Point = Nothing
         ' A missing or invalid anchor or vector skips only this iteration, and nothing is added
         ' for that pair.
-        If Not iData.GetData(0, m_anchor) Then Return
-        If Not m_anchor.IsValid Then Return
+        If Not iData.GetData(0, anchor) Then Return
+        If Not anchor.IsValid Then Return
 
-        Dim m_vector As GH_Vector = Nothing
-        If Not iData.GetData(1, m_vector) Then Return
-        If Not m_vector.IsValid Then Return
+        Dim vector As GH_Vector = Nothing
+        If Not iData.GetData(1, vector) Then Return
+        If Not vector.IsValid Then Return
 
-        m_bucket.AddVector(m_anchor.Point, m_vector)
+        m_bucket.AddVector(anchor.Point, vector)
     End Sub
 
     Protected Overrides Sub Menu_AppendCustomComponentItems(ByVal iMenu As System.Windows.Forms.ToolStripDropDown)
