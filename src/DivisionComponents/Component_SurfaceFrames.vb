@@ -94,10 +94,10 @@ Namespace DivisionComponents
           ' than V+1.
           If surface.Trimmed = False OrElse surface.IsPointOnFace(u, v) Then
 
-            Dim Fframe As RMA.OpenNURBS.OnPlane = surface.FrameAt(u, v)
+            Dim frame As RMA.OpenNURBS.OnPlane = surface.FrameAt(u, v)
 
-            If Not (Fframe Is Nothing) Then
-              frames.Add(New GH_Plane(surface.FrameAt(u, v)))
+            If Not (frame Is Nothing) Then
+              frames.Add(New GH_Plane(frame))
               ' Within a branch, params stays index-aligned with frames, because both are added
               ' only when a frame exists.
               params.Add(New GH_Point(u, v, 0.0))

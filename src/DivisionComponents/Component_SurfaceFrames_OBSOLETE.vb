@@ -77,10 +77,10 @@ Namespace DivisionComponents
           ' are dropped, so the output can hold fewer than (U+1)*(V+1) items.
           If surface.Trimmed = False OrElse surface.IsPointOnFace(u, v) Then
 
-            Dim Fframe As RMA.OpenNURBS.OnPlane = surface.FrameAt(u, v)
+            Dim frame As RMA.OpenNURBS.OnPlane = surface.FrameAt(u, v)
 
-            If Not (Fframe Is Nothing) Then
-              frames.Add(New GH_Plane(surface.FrameAt(u, v)))
+            If Not (frame Is Nothing) Then
+              frames.Add(New GH_Plane(frame))
               ' A parameter point is added only together with a frame, so both lists stay
               ' index-aligned. Z is always 0.
               params.Add(New GH_Point(u, v, 0.0))

@@ -88,7 +88,7 @@ Namespace GridComponents
 
         Top_Path = Top_Path + 1
 
-        Dim x0 As Double = CDbl(i) * CDbl(cell_size)
+        Dim x0 As Double = i * cell_size
         Dim x1 As Double = x0 + cell_size
 
         Dim layer_outlines As New List(Of GH_Curve)()
@@ -96,7 +96,7 @@ Namespace GridComponents
 
         For j As Integer = 0 To y_count
 
-          Dim y0 As Double = CDbl(j) * CDbl(cell_size)
+          Dim y0 As Double = j * cell_size
           Dim y1 As Double = y0 + cell_size
 
           ' The last row and column lie on the far edge and add corner points only, no cell.
@@ -223,7 +223,7 @@ Namespace GridComponents
 
         Top_Path = Top_Path + 1
 
-        Dim x0 As Double = CDbl(i) * CDbl(cell_size_x)
+        Dim x0 As Double = i * cell_size_x
         Dim x1 As Double = x0 + cell_size_x
 
         Dim layer_outlines As New List(Of GH_Curve)()
@@ -231,7 +231,7 @@ Namespace GridComponents
 
         For j As Integer = 0 To y_count
 
-          Dim y0 As Double = CDbl(j) * CDbl(cell_size_y)
+          Dim y0 As Double = j * cell_size_y
           Dim y1 As Double = y0 + cell_size_y
 
           ' Only cells inside the extents get an outline. The final row and column give points
@@ -373,7 +373,7 @@ Namespace GridComponents
 
           ' Rows are 2*dx apart, the full hexagon height. With S=1, even columns have y = 0, 1.732
           ' and odd columns have y = 0.866, 2.598.
-          Dim y As Double = CDbl(j) * (2.0 * dx) + r
+          Dim y As Double = j * (2.0 * dx) + r
 
 
           Dim outline As New RMA.OpenNURBS.OnPolyline()

@@ -27,7 +27,7 @@ Namespace GridComponents
             pManager.Register_CurveParam("Cells", "C", "Grid cell outlines")
             pManager.Register_PointParam("Points", "P", "Points at grid centers")
             ' Hides the preview of the centre points by default. The cell outlines stay visible.
-            DirectCast(pManager.Param(1), IGH_ActiveObject).Hidden = True
+            pManager.Param(1).Hidden = True
         End Sub
 
         Public Overrides ReadOnly Property Exposure() As GH_Exposure
@@ -56,11 +56,11 @@ Namespace GridComponents
             Dim branch As Integer
 
             Dim basePlane As OnPlane = Nothing
-            If Not DA.GetData(Of OnPlane)(0, basePlane) Then Return
+            If Not DA.GetData(0, basePlane) Then Return
             Dim edgeSize As Double
-            If Not DA.GetData(Of Double)(1, edgeSize) Then Return
-            If Not DA.GetData(Of Integer)(2, extentX) Then Return
-            If Not DA.GetData(Of Integer)(3, extentY) Then Return
+            If Not DA.GetData(1, edgeSize) Then Return
+            If Not DA.GetData(2, extentX) Then Return
+            If Not DA.GetData(3, extentY) Then Return
 
             ' Edge size is not checked here. Only extents below 1 are rejected.
             If extentX < 1 OrElse extentY < 1 Then
@@ -134,7 +134,7 @@ Namespace GridComponents
 
     End Class
 
-    Partial Public Class Component_SphericalDistribution
+    Public Class Component_SphericalDistribution
         Inherits GH_Component
 
         Public Sub New()
@@ -183,9 +183,9 @@ Namespace GridComponents
             Dim radius As Double = 0.0
             count = 0
 
-            If Not DA.GetData(Of On3dPoint)(0, center) Then Return
-            If Not DA.GetData(Of Double)(1, radius) Then Return
-            If Not DA.GetData(Of Integer)(2, count) Then Return
+            If Not DA.GetData(0, center) Then Return
+            If Not DA.GetData(1, radius) Then Return
+            If Not DA.GetData(2, count) Then Return
 
             If radius <= 0.0 Then
                 AddRuntimeMessage(GH_RuntimeMessageLevel.Error, "Sphere radius must be larger than zero")

@@ -96,7 +96,7 @@ Public Class Component_VectorAngle : Inherits GH_Component
     dProduct = Math.Min(dProduct, 1.0)
     dProduct = Math.Max(dProduct, -1.0)
 
-    Return Global.System.Math.Acos(dProduct)
+    Return Math.Acos(dProduct)
   End Function
 
 
@@ -133,13 +133,13 @@ Public Class Component_VectorAngle : Inherits GH_Component
     dProduct = Math.Min(dProduct, 1.0)
     dProduct = Math.Max(dProduct, -1.0)
 
-    Dim dAngle As Double = Global.System.Math.Acos(dProduct)
+    Dim dAngle As Double = Math.Acos(dProduct)
 
 
     ' Check special cases
-    If Global.System.Math.Abs(dAngle) < 1.0E-32 Then
+    If Math.Abs(dAngle) < 1.0E-32 Then
       Return 0.0
-    ElseIf Global.System.Math.Abs(dAngle - Math.PI) < 1.0E-32 Then
+    ElseIf Math.Abs(dAngle - Math.PI) < 1.0E-32 Then
       Return Math.PI
     End If
 

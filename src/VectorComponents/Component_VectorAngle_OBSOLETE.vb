@@ -68,7 +68,7 @@ Public Class Component_VectorAngle_OBSOLETE : Inherits GH_Component
     ' The clamp keeps the value in range.
     val_A = Math.Min(val_A, 1.0)
     val_A = Math.Max(val_A, -1.0)
-    val_A = Global.System.Math.Acos(val_A)
+    val_A = Math.Acos(val_A)
 
     ' The reflex angle completes the full turn, e.g. pi/2 gives 3pi/2.
     Dim val_B As Double = Math.PI * 2.0 - val_A

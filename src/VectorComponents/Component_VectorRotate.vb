@@ -41,7 +41,7 @@ Public Class Component_VectorRotate : Inherits GH_Component
   Protected Overrides Sub SolveInstance(ByVal iData As IGH_DataAccess)
 
     Dim ptr_V As On3dVector = Nothing
-    Dim ptr_X As On3dVector = Nothing : ptr_X = Nothing
+    Dim ptr_X As On3dVector = Nothing
     Dim val_A As Double
 
     If Not iData.GetData(0, ptr_V) Then Exit Sub
