@@ -51,7 +51,7 @@ Namespace PointComponents
             Dim rho As GH_Number
             Dim z As GH_Number
             Dim pt As On3dPoint
-            Dim r As Double
+            Dim x As Double
             Dim y As Double
 
             plane = Nothing
@@ -71,14 +71,13 @@ Namespace PointComponents
             If (Not z.IsValid) Then Return
 
             ' Compute point
-            r = rho.Value * Math.Cos(theta.Value)
-            ' Despite its name, r holds the plane x coordinate. For example, angle pi/2 with
-            ' radius 2 gives x = 0 and y = 2. A negative radius mirrors the point through the
-            ' plane origin.
+            x = rho.Value * Math.Cos(theta.Value)
+            ' For example, angle pi/2 with radius 2 gives x = 0 and y = 2. A negative radius mirrors
+            ' the point through the plane origin.
             y = rho.Value * Math.Sin(theta.Value)
             ' The coordinates are measured from the plane origin along its axes, and the elevation
             ' runs along the plane normal.
-            pt = plane.PointAt(r, y, z.Value)
+            pt = plane.PointAt(x, y, z.Value)
             iData.SetData(0, pt)
         End Sub
     End Class
