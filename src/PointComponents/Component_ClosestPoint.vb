@@ -45,21 +45,21 @@ Namespace PointComponents
             pManager.Register_DoubleParam("Distance", "D", "Distance between [P] and [S](i)")
         End Sub
         Protected Overrides Sub SolveInstance(ByVal iData As IGH_DataAccess)
-            Dim setPtGoo As GH_Point
+            Dim ptGoo As GH_Point
             Dim setPtGooList As List(Of GH_Point) = New List(Of GH_Point)
             Dim testPt As On3dPoint
             Dim idx As Integer
             Dim d As Double
             Dim dist As Double
 
-            setPtGoo = Nothing
+            ptGoo = Nothing
 
-            If (Not iData.GetData(0, setPtGoo)) Then Return
+            If (Not iData.GetData(0, ptGoo)) Then Return
             If (Not iData.GetDataList(1, setPtGooList)) Then Return
 
-            If (Not setPtGoo.IsValid) Then Return
+            If (Not ptGoo.IsValid) Then Return
 
-            testPt = setPtGoo.Point
+            testPt = ptGoo.Point
             ' An idx of -1 means nothing has been found yet. Starting d at MaxValue lets the first
             ' valid entry always win.
             idx = -1

@@ -47,17 +47,17 @@ Namespace PointComponents
             Dim gridPlane As GH_Plane = Nothing
             Dim xDivCount As GH_Integer = Nothing
             Dim yDivCount As GH_Integer = Nothing
-            Dim pointSizeX As GH_Number = Nothing
+            Dim gridSize As GH_Number = Nothing
 
             If Not iData.GetData(0, gridPlane) Then Return
             If Not iData.GetData(1, xDivCount) Then Return
             If Not iData.GetData(2, yDivCount) Then Return
-            If Not iData.GetData(3, pointSizeX) Then Return
+            If Not iData.GetData(3, gridSize) Then Return
 
             If Not gridPlane.IsValid Then Return
             If Not xDivCount.IsValid Then Return
             If Not yDivCount.IsValid Then Return
-            If Not pointSizeX.IsValid Then Return
+            If Not gridSize.IsValid Then Return
 
             ' The counts are half-extents, and Abs makes negative counts act like positive ones. X
             ' = 5 and Y = 5 give indices -5 to 5, so 11 × 11 = 121 points.
@@ -74,9 +74,9 @@ Namespace PointComponents
             ' X is the outer loop, so points are listed column by column, with y varying fastest.
             For indexX = -xDivisions To xDivisions
                 For indexY = -yDivisions To yDivisions
-                    x = indexX * pointSizeX.Value
+                    x = indexX * gridSize.Value
                     ' The single spacing S is used for both axes, so cells are always square.
-                    y = indexY * pointSizeX.Value
+                    y = indexY * gridSize.Value
                     outputPoints.Add(New GH_Point(gridPlane.PointAt(x, y)))
                 Next
             Next
@@ -93,17 +93,17 @@ Namespace PointComponents
             For indexX = -xDivisions To xDivisions - 1
                 For indexY = -yDivisions To yDivisions - 1
                     cell = New OnPolyline
-                    cell.Append(gridPlane.PointAt((indexX + 0) * pointSizeX.Value, (indexY + 0) * pointSizeX.Value))
-                    cell.Append(gridPlane.PointAt((indexX + 1) * pointSizeX.Value, (indexY + 0) * pointSizeX.Value))
-                    cell.Append(gridPlane.PointAt((indexX + 1) * pointSizeX.Value, (indexY + 1) * pointSizeX.Value))
-                    cell.Append(gridPlane.PointAt((indexX + 0) * pointSizeX.Value, (indexY + 1) * pointSizeX.Value))
+                    cell.Append(gridPlane.PointAt((indexX + 0) * gridSize.Value, (indexY + 0) * gridSize.Value))
+                    cell.Append(gridPlane.PointAt((indexX + 1) * gridSize.Value, (indexY + 0) * gridSize.Value))
+                    cell.Append(gridPlane.PointAt((indexX + 1) * gridSize.Value, (indexY + 1) * gridSize.Value))
+                    cell.Append(gridPlane.PointAt((indexX + 0) * gridSize.Value, (indexY + 1) * gridSize.Value))
                     ' Repeating the first vertex closes each cell outline into five vertices.
                     cell.Append(cell.First)
                     outputCells.Add(New GH_Curve(New OnPolylineCurve(cell)))
                     ' Each centre plane keeps the base plane's orientation and only moves its
                     ' origin to the middle of the cell.
                     Dim outputPlane As OnPlane = New OnPlane(gridPlane)
-                    outputPlane.origin = gridPlane.PointAt((indexX + 0.5) * pointSizeX.Value, (indexY + 0.5) * pointSizeX.Value)
+                    outputPlane.origin = gridPlane.PointAt((indexX + 0.5) * gridSize.Value, (indexY + 0.5) * gridSize.Value)
                     outputCenters.Add(New GH_Plane(outputPlane))
                 Next
             Next

@@ -50,12 +50,12 @@ Namespace PointComponents
         End Sub
         Protected Overrides Sub SolveInstance(ByVal DA As IGH_DataAccess)
             Dim GH_pt As GH_Point = Nothing
-            Dim pt As On3dPoint, GH_g As GH_Boolean = Nothing
+            Dim pt As On3dPoint, GH_closest As GH_Boolean = Nothing
             Dim IGH_g As List(Of IGH_GeometricGoo) = New List(Of IGH_GeometricGoo)
 
             ' Retrieve data from connected inputs
             If Not DA.GetData(0, GH_pt) Then Exit Sub
-            If Not DA.GetData(2, GH_g) Then Exit Sub
+            If Not DA.GetData(2, GH_closest) Then Exit Sub
             If Not DA.GetDataList(1, IGH_g) Then Exit Sub
 
             ' Abort solver if any data is invalid
@@ -66,7 +66,7 @@ Namespace PointComponents
             ' Retrieve point
             pt = GH_pt.Point
 
-            If GH_g.Value Then
+            If GH_closest.Value Then
                 ' Since we are only interested in the closest point,
                 ' Iterate throughout the geometry, and output the
                 ' closest point and its corresponding distance.
@@ -174,10 +174,10 @@ Namespace PointComponents
                 ' The arc parameter from ClosestPointTo is used as returned, with no clamping.
                 Return geo_arc.PointAt(t0)
             ElseIf (TypeOf (geo) Is GH_Circle) Then
-                Dim geo_crv As GH_Circle = geo
+                Dim geo_circle As GH_Circle = geo
                 Dim t0 As Double
-                geo_crv.ClosestPointTo(pt, t0)
-                Return geo_crv.PointAt(t0)
+                geo_circle.ClosestPointTo(pt, t0)
+                Return geo_circle.PointAt(t0)
             Else
                 If (TypeOf (geo) Is GH_Curve) Then
                     Dim geo_crv As GH_Curve = geo

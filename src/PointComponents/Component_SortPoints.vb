@@ -46,10 +46,10 @@ Namespace PointComponents
                 ElseIf (other.m_pt Is Nothing) Then
                     Return (1)
                 End If
-                Dim x As Integer = m_pt.x.CompareTo(other.m_pt.x)
-                If (x <> 0) Then Return x
-                x = m_pt.y.CompareTo(other.m_pt.y)
-                If (x <> 0) Then Return x
+                Dim order As Integer = m_pt.x.CompareTo(other.m_pt.x)
+                If (order <> 0) Then Return order
+                order = m_pt.y.CompareTo(other.m_pt.y)
+                If (order <> 0) Then Return order
                 Return m_pt.z.CompareTo(other.m_pt.z)
             End Function
         End Class
