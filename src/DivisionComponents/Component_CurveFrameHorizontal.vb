@@ -50,8 +50,8 @@ Public Class Component_CurveFrameHorizontal
         tan.Z = 0 : tan.Unitize()
         If tan.IsTiny Then tan.Set(1, 0, 0)
 
-        Dim neg As On3dVector = OnUtil.ON_CrossProduct(New On3dVector(0, 0, 1), tan)
-        Dim F As New OnPlane(C.PointAt(tt), tan, neg)
+        Dim yAxis As On3dVector = OnUtil.ON_CrossProduct(New On3dVector(0, 0, 1), tan)
+        Dim F As New OnPlane(C.PointAt(tt), tan, yAxis)
 
         iData.SetData(0, F)
 

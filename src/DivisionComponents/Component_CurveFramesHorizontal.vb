@@ -41,38 +41,38 @@ Public Class Component_CurveFramesHorizontal
         If Not cGH.IsValid Then Return
         If Not nGH.IsValid Then Return
 
-        Dim CC As IOnCurve = cGH.Curve
+        Dim C As IOnCurve = cGH.Curve
 
-        Dim P As New ArrayOn3dPoint
-        Dim R As New Arraydouble
+        Dim points As New ArrayOn3dPoint
+        Dim params As New Arraydouble
 
-        Dim FF As New List(Of GH_Plane)
-        Dim TT As New List(Of GH_Number)
+        Dim frames As New List(Of GH_Plane)
+        Dim parameters As New List(Of GH_Number)
 
         ' If division fails, both outputs receive empty lists and no message is raised.
-        If RhUtil.RhinoDivideCurve(CC, CInt(nGH), 0, False, True, P, R) Then
+        If RhUtil.RhinoDivideCurve(C, CInt(nGH), 0, False, True, points, params) Then
 
-            For Each t As Double In R
+            For Each t As Double In params
 
-                Dim tan As On3dVector = CC.TangentAt(t)
+                Dim tan As On3dVector = C.TangentAt(t)
                 ' A vertical tangent flattens to zero length and cannot be unitized. That point is
                 ' skipped in both outputs, so F and t stay paired but can hold fewer items than
                 ' there are division points.
                 tan.Z = 0 : If Not tan.Unitize Then Continue For
                 ' Z crossed with a horizontal unit tangent is horizontal and perpendicular to it,
                 ' so the frame never tilts.
-                Dim neg As On3dVector = OnUtil.ON_CrossProduct(New On3dVector(0, 0, 1), tan)
-                Dim F As New OnPlane(CC.PointAt(t), tan, neg)
+                Dim yAxis As On3dVector = OnUtil.ON_CrossProduct(New On3dVector(0, 0, 1), tan)
+                Dim F As New OnPlane(C.PointAt(t), tan, yAxis)
 
-                FF.Add(New GH_Plane(F))
-                TT.Add(New GH_Number(t))
+                frames.Add(New GH_Plane(F))
+                parameters.Add(New GH_Number(t))
 
             Next
 
         End If
 
-        iData.SetDataList(0, FF)
-        iData.SetDataList(1, TT)
+        iData.SetDataList(0, frames)
+        iData.SetDataList(1, parameters)
 
     End Sub
 

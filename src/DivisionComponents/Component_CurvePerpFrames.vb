@@ -50,13 +50,13 @@ Public Class Component_CurvePerpFrames
 
         Dim C As IOnCurve = cGH.Curve
 
-        Dim P As New ArrayOn3dPoint
-        Dim R As New Arraydouble
+        Dim points As New ArrayOn3dPoint
+        Dim params As New Arraydouble
 
-        If RhUtil.RhinoDivideCurve(C, CInt(nGH), 0, False, True, P, R) Then
+        If RhUtil.RhinoDivideCurve(C, CInt(nGH), 0, False, True, points, params) Then
             ' Parameters are written before any frame work, so they are present on every path
             ' after a successful division, including when alignment fails.
-            iData.SetDataList(1, R)
+            iData.SetDataList(1, params)
 
             If aGH.Value Then
                 ' The curve's own frame at the domain start supplies the initial y axis for the
@@ -64,7 +64,7 @@ Public Class Component_CurvePerpFrames
                 Dim plnA As New OnPlane : C.FrameAt(C.Domain().Min(), plnA)
                 ' Copies the division parameters into a plain Double array for
                 ' RhinoGet1RailFrames.
-                Dim divs(R.Count - 1) As Double : For i As Integer = 0 To R.Count - 1 : divs(i) = R(i) : Next
+                Dim divs(params.Count - 1) As Double : For i As Integer = 0 To params.Count - 1 : divs(i) = params(i) : Next
                 Dim pln() As OnPlane = Nothing
 
                 If RhUtil.RhinoGet1RailFrames(C, divs, plnA.yaxis, pln) Then
@@ -104,7 +104,7 @@ Public Class Component_CurvePerpFrames
             End If
 
             Dim plnB As New List(Of GH_Plane)
-            For Each t As Double In R
+            For Each t As Double In params
                 plnB.Add(New GH_Plane(C.PointAt(t), C.TangentAt(t)))
             Next
             iData.SetDataList(0, plnB)

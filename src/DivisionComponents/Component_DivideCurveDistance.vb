@@ -83,11 +83,11 @@ Public Class Component_DivideCurveDistance
       ' Stopping once the domain end is reached keeps the next pass from hitting the end again.
       If t1 - t0 < 0.00000001 Then Exit Do
 
-      Dim pair As New On3dPoint(ssi.First.m_pointA(0))
+      Dim hitPoint As New On3dPoint(ssi.First.m_pointA(0))
       ' The sphere is moved by the step vector rather than rebuilt, which recenters it on the
       ' point just found.
-      ssp_srf.Translate(pair - startPoint)
-      startPoint = pair
+      ssp_srf.Translate(hitPoint - startPoint)
+      startPoint = hitPoint
     Loop While True
 
 

@@ -32,14 +32,14 @@ Public Class Component_DivideCurve_OBSOLETE
 
   Protected Overrides Sub SolveInstance(ByVal iData As Grasshopper.Kernel.IGH_DataAccess)
     Dim goo_Curve As GH_Curve = Nothing
-    Dim tValue As Integer = -1
+    Dim segmentCount As Integer = -1
     Dim crv As OnCurve
 
     If Not iData.GetData(0, goo_Curve) Then Return
-    If Not iData.GetData(1, tValue) Then Return
+    If Not iData.GetData(1, segmentCount) Then Return
 
     ' Zero or negative segment counts end the solve with no output.
-    If goo_Curve Is Nothing Or tValue <= 0 Then Return
+    If goo_Curve Is Nothing Or segmentCount <= 0 Then Return
 
     crv = goo_Curve.Curve
     If crv Is Nothing Then
@@ -49,8 +49,8 @@ Public Class Component_DivideCurve_OBSOLETE
     Dim points As New ArrayOn3dPoint
     Dim params As New Arraydouble
 
-    ' A length of 0 makes this divide by the segment count tValue.
-    If RhUtil.RhinoDivideCurve(crv, tValue, 0, False, True, points, params) Then
+    ' A length of 0 makes this divide by segmentCount.
+    If RhUtil.RhinoDivideCurve(crv, segmentCount, 0, False, True, points, params) Then
       ' Tangents are evaluated on the curve at each returned parameter.
       Dim tangents As New Collections.Generic.List(Of On3dVector)
       For Each t As Double In params

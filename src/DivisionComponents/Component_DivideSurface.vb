@@ -90,11 +90,11 @@ Public Class Component_DivideSurface
                     ptl.Add(New GH_Point(pt))
                     ' The normal is evaluated only when the point succeeded. Otherwise its slot
                     ' holds Nothing.
-                    Dim nn As On3dVector = _srf.NormalAt(u, v)
-                    If (nn Is Nothing) Then
+                    Dim normal As On3dVector = _srf.NormalAt(u, v)
+                    If (normal Is Nothing) Then
                         nvc.Add(Nothing)
                     Else
-                        nvc.Add(New GH_Vector(nn))
+                        nvc.Add(New GH_Vector(normal))
                     End If
                 End If
 

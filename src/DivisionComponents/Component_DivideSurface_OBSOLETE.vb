@@ -67,8 +67,8 @@ Public Class Component_DivideSurface_OBSOLETE
         Dim uStep As Double = uInt.Length / _uCount.Value
         Dim vStep As Double = vInt.Length / _vCount.Value
 
-        Dim ppt As New List(Of GH_Point)
-        Dim nnn As New List(Of GH_Vector)
+        Dim points As New List(Of GH_Point)
+        Dim normals As New List(Of GH_Vector)
         Dim uvp As New List(Of GH_Point)
 
         Dim u As Double = 0
@@ -80,24 +80,24 @@ Public Class Component_DivideSurface_OBSOLETE
         For u = uInt.Min To (uInt.Max + (0.1 * uStep)) Step uStep
             For v = vInt.Min To (vInt.Max + (0.1 * vStep)) Step vStep
 
-                Dim ptt As On3dPoint = _srf.PointAt(u, v)
+                Dim pt As On3dPoint = _srf.PointAt(u, v)
                 ' A failed evaluation drops the sample from all three lists together, so they stay
                 ' index-matched. After a drop, however, list indices no longer map to grid rows.
-                If (ptt Is Nothing) Then Continue For
+                If (pt Is Nothing) Then Continue For
 
-                Dim nnt As On3dVector = _srf.NormalAt(u, v)
-                If (nnt Is Nothing) Then Continue For
+                Dim normal As On3dVector = _srf.NormalAt(u, v)
+                If (normal Is Nothing) Then Continue For
 
-                ppt.Add(New GH_Point(ptt))
-                nnn.Add(New GH_Vector(nnt))
+                points.Add(New GH_Point(pt))
+                normals.Add(New GH_Vector(normal))
                 ' The uv pair is stored as a point with z = 0.
                 uvp.Add(New GH_Point(u, v, 0))
 
             Next
         Next
 
-        iData.SetDataList(0, ppt)
-        iData.SetDataList(1, nnn)
+        iData.SetDataList(0, points)
+        iData.SetDataList(1, normals)
         iData.SetDataList(2, uvp)
 
     End Sub

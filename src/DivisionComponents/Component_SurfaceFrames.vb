@@ -74,7 +74,7 @@ Namespace DivisionComponents
       Data_Path = New GH_Path(DA.ParameterTargetPath(0))
       Data_Path = Data_Path.AppendElement(DA.ParameterTargetIndex(0))
 
-      Dim PointsTree As New GH_Structure(Of GH_Point)()
+      Dim ParamsTree As New GH_Structure(Of GH_Point)()
       Dim FramesTree As New GH_Structure(Of GH_Plane)()
 
       ' Starts at -1 so the first increment gives branch 0.
@@ -109,12 +109,12 @@ Namespace DivisionComponents
         ' The branch number always equals the u sample index, even when trimming leaves this
         ' column short.
         FramesTree.AppendRange(frames, Data_Path.AppendElement(U_Path))
-        PointsTree.AppendRange(params, Data_Path.AppendElement(U_Path))
+        ParamsTree.AppendRange(params, Data_Path.AppendElement(U_Path))
 
       Next u
 
       DA.SetDataTree(0, FramesTree)
-      DA.SetDataTree(1, PointsTree)
+      DA.SetDataTree(1, ParamsTree)
 
     End Sub
 
