@@ -73,7 +73,7 @@ Namespace GridComponents
       End If
 
       Dim cell_outlines As New GH_Structure(Of GH_Curve)()
-      Dim cell_params As New GH_Structure(Of GH_Point)()
+      Dim cell_points As New GH_Structure(Of GH_Point)()
       ' The input item index is appended so that each plane gets a separate sub-tree of branches.
       Dim Data_Path As GH_Path = New GH_Path(DA.ParameterTargetPath(0))
       Data_Path = Data_Path.AppendElement(DA.ParameterTargetIndex(0))
@@ -92,7 +92,7 @@ Namespace GridComponents
         Dim x1 As Double = x0 + cell_size
 
         Dim layer_outlines As New List(Of GH_Curve)()
-        Dim layer_cells As New List(Of GH_Point)()
+        Dim layer_points As New List(Of GH_Point)()
 
         For j As Integer = 0 To y_count
 
@@ -113,11 +113,11 @@ Namespace GridComponents
 
           ' Each point is the lower-left corner of its cell in plane coordinates. A branch
           ' therefore holds Ey+1 points.
-          layer_cells.Add(New GH_Point(plane.PointAt(x0, y0)))
+          layer_points.Add(New GH_Point(plane.PointAt(x0, y0)))
 
         Next j
 
-        cell_params.AppendRange(layer_cells, Data_Path.AppendElement(Top_Path))
+        cell_points.AppendRange(layer_points, Data_Path.AppendElement(Top_Path))
 
         ' The final column has no outlines, so the outline tree has Ex branches and the point tree
         ' has Ex+1. The first Ex branches use matching paths.
@@ -128,7 +128,7 @@ Namespace GridComponents
       Next i
 
       DA.SetDataTree(0, cell_outlines)
-      DA.SetDataTree(1, cell_params)
+      DA.SetDataTree(1, cell_points)
 
     End Sub
 
@@ -208,7 +208,7 @@ Namespace GridComponents
       End If
 
       Dim cell_outlines As New GH_Structure(Of GH_Curve)()
-      Dim cell_params As New GH_Structure(Of GH_Point)()
+      Dim cell_points As New GH_Structure(Of GH_Point)()
 
       Dim Data_Path As GH_Path
       Data_Path = New GH_Path(DA.ParameterTargetPath(0))
@@ -227,7 +227,7 @@ Namespace GridComponents
         Dim x1 As Double = x0 + cell_size_x
 
         Dim layer_outlines As New List(Of GH_Curve)()
-        Dim layer_cells As New List(Of GH_Point)()
+        Dim layer_points As New List(Of GH_Point)()
 
         For j As Integer = 0 To y_count
 
@@ -245,10 +245,10 @@ Namespace GridComponents
             outline.Append(plane.PointAt(x0, y0))
             layer_outlines.Add(New GH_Curve(New RMA.OpenNURBS.OnPolylineCurve(outline)))
           End If
-          layer_cells.Add(New GH_Point(plane.PointAt(x0, y0)))
+          layer_points.Add(New GH_Point(plane.PointAt(x0, y0)))
         Next j
 
-        cell_params.AppendRange(layer_cells, Data_Path.AppendElement(Top_Path))
+        cell_points.AppendRange(layer_points, Data_Path.AppendElement(Top_Path))
 
         ' There is no outline branch for the last column. The point tree has one more branch than
         ' the outline tree.
@@ -259,7 +259,7 @@ Namespace GridComponents
       Next
 
       DA.SetDataTree(0, cell_outlines)
-      DA.SetDataTree(1, cell_params)
+      DA.SetDataTree(1, cell_points)
 
     End Sub
 
@@ -345,7 +345,7 @@ Namespace GridComponents
       Dim x1 As Double = cell_size * 0.5
 
       Dim cell_outlines As New GH_Structure(Of GH_Curve)()
-      Dim cell_params As New GH_Structure(Of GH_Point)()
+      Dim cell_points As New GH_Structure(Of GH_Point)()
 
       Dim Data_Path As GH_Path
       Data_Path = New GH_Path(DA.ParameterTargetPath(0))
@@ -367,7 +367,7 @@ Namespace GridComponents
         Dim x As Double = 1.5 * i * cell_size
 
         Dim layer_outlines As New List(Of GH_Curve)()
-        Dim layer_cells As New List(Of GH_Point)()
+        Dim layer_points As New List(Of GH_Point)()
 
         For j As Integer = 0 To y_count - 1
 
@@ -387,18 +387,18 @@ Namespace GridComponents
           outline.Append(plane.PointAt(x + x2, y))
 
           layer_outlines.Add(New GH_Curve(New RMA.OpenNURBS.OnPolylineCurve(outline)))
-          layer_cells.Add(New GH_Point(plane.PointAt(x, y)))
+          layer_points.Add(New GH_Point(plane.PointAt(x, y)))
 
         Next j
 
         ' Outlines and centers share the same branch path and order, one of each per cell.
         cell_outlines.AppendRange(layer_outlines, Data_Path.AppendElement(Top_Path))
-        cell_params.AppendRange(layer_cells, Data_Path.AppendElement(Top_Path))
+        cell_points.AppendRange(layer_points, Data_Path.AppendElement(Top_Path))
 
       Next i
 
       DA.SetDataTree(0, cell_outlines)
-      DA.SetDataTree(1, cell_params)
+      DA.SetDataTree(1, cell_points)
 
     End Sub
 
