@@ -66,9 +66,9 @@ Namespace HyperbolicMath
             ' Only the world X and Y of the plane origin are subtracted, which moves the point
             ' into unit-disc coordinates before the radius scaling.
             y -= disc.plane.origin.y
-            Dim z As Double = 1.0 / disc.radius
-            x *= z
-            y *= z
+            Dim scale As Double = 1.0 / disc.radius
+            x *= scale
+            y *= scale
 
             ' The result is in unit-disc units, so the scaling and translation below undo the
             ' steps above in reverse order.
@@ -119,9 +119,9 @@ Namespace HyperbolicMath
             If d0 < tolerance Then Return HyperbolicSegment.Invalid
             Dim d1 As Double = 1.0 / d0
 
-            Dim unit As New OpenNURBS.On3dVector(x0, y0, 0.0)
-            unit.Unitize()
-            unit *= d1
+            Dim inverse As New OpenNURBS.On3dVector(x0, y0, 0.0)
+            inverse.Unitize()
+            inverse *= d1
 
             ' The segment lies on the circle through both points and the first point's inverse; it
             ' is straight when both points lie on one diameter.
@@ -131,11 +131,11 @@ Namespace HyperbolicMath
             End If
             Dim p0 As New OpenNURBS.On3dPoint(x0, y0, 0.0)
             Dim p1 As New OpenNURBS.On3dPoint(x1, y1, 0.0)
-            Dim circle As New OpenNURBS.OnArc(p0, p1, New OpenNURBS.On3dPoint(unit.x, unit.y, 0.0))
+            Dim circle As New OpenNURBS.OnArc(p0, p1, New OpenNURBS.On3dPoint(inverse.x, inverse.y, 0.0))
             ' The arc inside the disc lies on the far side of the chord from the inverse point.
             Dim n As New OpenNURBS.On3dVector(y0 - y1, x1 - x0, 0.0)
             n.Unitize()
-            If (unit.x - x0) * n.x + (unit.y - y0) * n.y > 0 Then n = -n
+            If (inverse.x - x0) * n.x + (inverse.y - y0) * n.y > 0 Then n = -n
             arc = New OpenNURBS.OnArc(p0, circle.plane.origin + n * circle.radius, p1)
             Return HyperbolicSegment.Arc
         End Function
