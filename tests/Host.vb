@@ -5,6 +5,10 @@ Imports Grasshopper.Kernel.Types
 Imports RMA.OpenNURBS
 Imports Xunit
 
+' Each test loads the plug-in file; under Mono two threads loading it at once once failed with
+' "Invalid Image", so tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>Loads and solves components through the example host, as the program does.</summary>
 Public Module Host
 
