@@ -21,12 +21,8 @@ Namespace Grasshopper.Kernel
         [Error]
     End Enum
 
-    Public Interface IGH_ActiveObject
-        Property Hidden() As Boolean
-    End Interface
-
     ''' <summary>One input or output of a component, with the data tree it holds.</summary>
-    Public Class GH_Param : Implements IGH_ActiveObject
+    Public Class GH_Param
         Public ReadOnly Name As String
         Public ReadOnly NickName As String
         Public ReadOnly Description As String
@@ -44,7 +40,7 @@ Namespace Grasshopper.Kernel
             Me.ListAccess = listAccess
         End Sub
 
-        Public Property Hidden() As Boolean Implements IGH_ActiveObject.Hidden
+        Public Property Hidden() As Boolean
 
         ''' <summary>Adds values under path, each cast into this parameter's goo.</summary>
         Public Sub AddVolatileData(ByVal path As GH_Path, ByVal ParamArray values As Object())
